@@ -75,9 +75,9 @@ Public Class Ticket
     Private Function HttpUploadFile()
         Try
 
-            Dim NombreFic = "TicketHttp_." & ZenbeLorF.TipoGraph
+            Dim NombreFic = IO.Path.Combine(My.Application.Info.DirectoryPath, "Temp", "TicketHttp_." & ZenbeLorF.TipoGraph)
             ' The image is written to disk first because AddFile attaches it from this path.
-            PictureSPool.Image.Save(My.Application.Info.DirectoryPath & "\Temp\" & NombreFic, ZenbeLorF.oImageFormat)
+            PictureSPool.Image.Save(NombreFic, ZenbeLorF.oImageFormat)
             Dim cliente As RestSharp.RestClient = New RestSharp.RestClient(ZenbeLorF.URLT)
             cliente.Timeout = -1
             Dim request As RestSharp.RestRequest = New RestSharp.RestRequest(RestSharp.Method.POST)
@@ -94,7 +94,7 @@ Public Class Ticket
             ' Day comes first, so the fifth of March is sent as "05/03/" plus the year.
             request.AddParameter("fechacompra", Format(Date.Now(), "dd/MM/yyyy"))
             request.AddParameter("validezticket", "9")
-            request.AddFile("imagen", My.Application.Info.DirectoryPath & "\Temp\" & NombreFic)
+            request.AddFile("imagen", NombreFic)
             request.AddParameter("tipoticket", "1")
             request.AddParameter("tipogeneral", "1")
             request.AddParameter("otrotipoticket", "Gasto")
@@ -190,7 +190,7 @@ Public Class Ticket
             ' otherwise it falls through to the XPS path.
             If JobObj.DataType.Contains("EMF") Then
                 Try
-                    Dim xpsDocument As New System.Windows.Xps.Packaging.XpsDocument(strDestFile, FileAccess.Read)
+                    AbreXPS(strDestFile)
 
                 Catch ex As Exception
                     TratadoEMF = True
@@ -230,33 +230,7 @@ Public Class Ticket
             If Not TratadoEMF Then
                 Try
 
-                    ' The XPS path reads RutaJob itself, not the copy, and renders only page 0.
-                    Dim xpsDocument As New System.Windows.Xps.Packaging.XpsDocument(RutaJob, FileAccess.Read)
-                    Dim fixedDocSeq As System.Windows.Documents.FixedDocumentSequence = xpsDocument.GetFixedDocumentSequence()
-                    For i As Integer = 0 To 0
-                        Dim documentPage As System.Windows.Documents.DocumentPage = fixedDocSeq.DocumentPaginator.GetPage(i)
-                        ' At 96 DPI one WPF unit is one pixel, so a 300x800 page gives a 300x800
-                        ' bitmap.
-                        Dim renderBitmap As New System.Windows.Media.Imaging.RenderTargetBitmap(CInt(documentPage.Size.Width), CInt(documentPage.Size.Height), 96.0, 96.0, System.Windows.Media.PixelFormats.[Default])
-                        renderBitmap.Render(documentPage.Visual)
-                        Dim ms As New System.IO.MemoryStream()
-                        Dim encoder As New System.Windows.Media.Imaging.BmpBitmapEncoder()
-                        encoder.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(CType(renderBitmap, System.Windows.Media.Imaging.BitmapSource)))
-                        encoder.Save(ms)
-                        If NumeroTrabajsoReales > 0 Then
-                            ImgTrab = CombineImages((New Bitmap(ms)))
-                        Else
-                            ' The uncropped first page is saved as PNG at NombreFic, the path
-                            ' stored as Fichero.
-                            PictureSPool.Image = New Bitmap(ms)
-                            PictureSPool.Image.Save(NombreFic, System.Drawing.Imaging.ImageFormat.Png)
-
-                            ImgTrab = Recorta(New Bitmap(ms))
-
-                        End If
-                        PictureSPool.Image = ImgTrab
-                    Next
-                    xpsDocument.Close()
+                    PintaXPS(RutaJob, NombreFic)
 
                 Catch
                 End Try
@@ -269,6 +243,7 @@ Public Class Ticket
                 oT.tipo = JobObj.DataType
                 oT.JobObj = JobObj
                 Trabajos.Add(oT)
+                NumeroTrabajsoReales += 1
             End If
 
         Catch ex As Exception
@@ -284,6 +259,44 @@ Public Class Ticket
         End Try
     End Sub
 
+
+    ''' <summary>
+    ''' WPF pieces of NuevoTrabajo, each in a method of its own: Mono compiles a whole method at
+    ''' once and has no WPF, so only these fail there and the EMF path of NuevoTrabajo still runs.
+    ''' </summary>
+    Private Sub AbreXPS(strDestFile As String)
+        Dim xpsDocument As New System.Windows.Xps.Packaging.XpsDocument(strDestFile, FileAccess.Read)
+    End Sub
+
+    Private Sub PintaXPS(RutaJob As String, NombreFic As String)
+        ' The XPS path reads RutaJob itself, not the copy, and renders only page 0.
+        Dim xpsDocument As New System.Windows.Xps.Packaging.XpsDocument(RutaJob, FileAccess.Read)
+        Dim fixedDocSeq As System.Windows.Documents.FixedDocumentSequence = xpsDocument.GetFixedDocumentSequence()
+        For i As Integer = 0 To 0
+            Dim documentPage As System.Windows.Documents.DocumentPage = fixedDocSeq.DocumentPaginator.GetPage(i)
+            ' At 96 DPI one WPF unit is one pixel, so a 300x800 page gives a 300x800
+            ' bitmap.
+            Dim renderBitmap As New System.Windows.Media.Imaging.RenderTargetBitmap(CInt(documentPage.Size.Width), CInt(documentPage.Size.Height), 96.0, 96.0, System.Windows.Media.PixelFormats.[Default])
+            renderBitmap.Render(documentPage.Visual)
+            Dim ms As New System.IO.MemoryStream()
+            Dim encoder As New System.Windows.Media.Imaging.BmpBitmapEncoder()
+            encoder.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(CType(renderBitmap, System.Windows.Media.Imaging.BitmapSource)))
+            encoder.Save(ms)
+            If NumeroTrabajsoReales > 0 Then
+                ImgTrab = CombineImages((New Bitmap(ms)))
+            Else
+                ' The uncropped first page is saved as PNG at NombreFic, the path
+                ' stored as Fichero.
+                PictureSPool.Image = New Bitmap(ms)
+                PictureSPool.Image.Save(NombreFic, System.Drawing.Imaging.ImageFormat.Png)
+
+                ImgTrab = Recorta(New Bitmap(ms))
+
+            End If
+            PictureSPool.Image = ImgTrab
+        Next
+        xpsDocument.Close()
+    End Sub
 
     Private Function Clone() As EMFSpoolfileReader.EMFSpoolfileReader
         Me.EMFRecordBase.Reset()

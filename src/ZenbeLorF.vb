@@ -40,8 +40,6 @@ Public Class ZenbeLorF
     Public Respuesta As Ticket
     Public RegistroF As ECOInicio
 
-    Public Declare Function WritePrivateProfileString Lib "kernel32.dll" Alias "WritePrivateProfileString" (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Boolean
-    Declare Function GetPrivateProfileString Lib "kernel32.dll" Alias "GetPrivateProfileString" (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As Text.StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
 
 
 #Region "Función para ocultar el mensaje al moverum mensaje"
@@ -67,6 +65,15 @@ Public Class ZenbeLorF
         InitializeComponent()
 
         sb = New Text.StringBuilder(500)
+        'Direcciones del servicio web; si no están en el ini se quedan las de arriba
+        GetPrivateProfileString("Definicion", "URLC", URLC, sb, sb.Capacity, My.Application.Info.DirectoryPath & "\ZenbeLor.ini")
+        URLC = sb.ToString
+        GetPrivateProfileString("Definicion", "URLT", URLT, sb, sb.Capacity, My.Application.Info.DirectoryPath & "\ZenbeLor.ini")
+        URLT = sb.ToString
+        GetPrivateProfileString("Definicion", "URLR", URLR, sb, sb.Capacity, My.Application.Info.DirectoryPath & "\ZenbeLor.ini")
+        URLR = sb.ToString
+        GetPrivateProfileString("Definicion", "URLIns", URLIns, sb, sb.Capacity, My.Application.Info.DirectoryPath & "\ZenbeLor.ini")
+        URLIns = sb.ToString
         res = GetPrivateProfileString("Definicion", "Comercio", "", sb, sb.Capacity, My.Application.Info.DirectoryPath & "\ZenbeLor.ini")
         If res = 0 Then
             'Creamos el registro
