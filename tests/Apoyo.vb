@@ -16,6 +16,7 @@ Public Module Apoyo
     Public ReadOnly Datos As String = Path.Combine(Carpeta, "datos")
     Private ReadOnly Formularios As New List(Of ZenbeLorF)
     Private Preparado As Boolean
+    Private Vigilante As Timer
 
     Public Function PuertoLibre() As Integer
         Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
@@ -42,13 +43,22 @@ Public Module Apoyo
             If Directory.Exists(Datos) Then Directory.Delete(Datos, True)
             Servidor.Servidor.Inicia(Puerto, Datos)
         End If
+        ' A minute on, whatever the test left open (a window, a message box) is closed, so that a
+        ' broken job makes the test fail instead of hanging in a modal loop.
+        If Vigilante IsNot Nothing Then Vigilante.Dispose()
+        Vigilante = New Timer With {.Interval = 60000}
+        AddHandler Vigilante.Tick,
+            Sub()
+                Vigilante.Stop()
+                For Each abierto In Application.OpenForms.Cast(Of Form)().Where(Function(x) Not TypeOf x Is ZenbeLorF).ToList()
+                    abierto.Close()
+                Next
+            End Sub
+        Vigilante.Start()
         ' Earlier widgets stop watching the printers; closing one would end the process.
         For Each f In Formularios
             f.PrinterMon = Nothing
             f.Hide()
-        Next
-        For Each t In Application.OpenForms.OfType(Of Ticket)().ToList()
-            t.Close()
         Next
         If Directory.Exists(Spool) Then Directory.Delete(Spool, True)
         Directory.CreateDirectory(Spool)
