@@ -16,4 +16,5 @@ ini=out/ZenbeLor/ZenbeLor.ini
 url=http://127.0.0.1:$port/api
 [ -f "$ini" ] || echo "[Definicion]" > "$ini"
 grep -q '^URLT=' "$ini" || printf 'URLC=%s/sector/\nURLT=%s/ticket/\nURLR=%s/comercio/\nURLIns=%s/comercio/@@@?cuotaactiva=0\n' "$url" "$url" "$url" "$url" >> "$ini"
-mono out/ZenbeLor/ZenbeLor.exe
+cd out/ZenbeLor
+mono ZenbeLor.exe
