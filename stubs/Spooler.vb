@@ -121,8 +121,8 @@ Namespace Global.PrinterQueueWatch
                 Try
                     Dim actuales = Directory.GetFiles(Carpeta(), "*.SHD")
                     SyncLock Trabajos
-                        For Each gone In Trabajos.Keys.Except(actuales).ToList()
-                            Trabajos.Remove(gone)
+                        For Each ido In Trabajos.Keys.Except(actuales).ToList()
+                            Trabajos.Remove(ido)
                         Next
                     End SyncLock
                     For Each shd In actuales
