@@ -49,10 +49,13 @@ Public Class Ticket
                     oPrintQueue.Pause()
                     o.JobObj.Delete()
                 Catch ex As Exception
+                    MsgBox(ex.Message)
                 Finally
                     oPrintQueue.Resume()
+                    oPrintQueue.Dispose()
                 End Try
             Next
+            oPrintServer.Dispose()
             Salida()
 
         End If
@@ -70,7 +73,7 @@ Public Class Ticket
 
     ''' <summary>
     ''' Returns "OK" only when the status name contains "OK" (200 gives "OK", 201 "Created" gives
-    ''' "KO"); any exception also gives "KO".
+    ''' "KO"); any exception also gives "KO", after its message is shown.
     ''' </summary>
     Private Function HttpUploadFile()
         Try
@@ -109,6 +112,7 @@ Public Class Ticket
             End If
             Return Resultado
         Catch ex As Exception
+            MsgBox(ex.Message)
             Return "KO"
         End Try
     End Function
@@ -204,7 +208,7 @@ Public Class Ticket
                         x.GetTruePageCount(strDestFile)
                     Catch ex2 As Exception
                         ' Just ignore this ?
-                        Console.Write("File is either corrupt or not an EMF format spool file - " & ex2.Message, "Error loading " & RutaJob)
+                        Console.Write("File is either corrupt or not an EMF format spool file - " & ex2.Message & " - Error loading " & RutaJob)
                     End Try
                     ' A job with no pages is released to print and, no longer paused, is not added
                     ' to Trabajos.
@@ -230,9 +234,11 @@ Public Class Ticket
             If Not TratadoEMF Then
                 Try
 
-                    PintaXPS(RutaJob, NombreFic)
+                    PintaXPS(strDestFile, NombreFic)
 
                 Catch
+                    ' A job that can't be rendered is released, like one with no pages.
+                    JobObj.Paused = False
                 End Try
             End If
 
@@ -255,7 +261,8 @@ Public Class Ticket
                 SvcControl("RESTART")
             End If
             oPrintQueue.Resume()
-
+            oPrintQueue.Dispose()
+            oPrintServer.Dispose()
         End Try
     End Sub
 
@@ -266,36 +273,40 @@ Public Class Ticket
     ''' </summary>
     Private Sub AbreXPS(strDestFile As String)
         Dim xpsDocument As New System.Windows.Xps.Packaging.XpsDocument(strDestFile, FileAccess.Read)
+        xpsDocument.Close()
     End Sub
 
     Private Sub PintaXPS(RutaJob As String, NombreFic As String)
-        ' The XPS path reads RutaJob itself, not the copy, and renders only page 0.
+        ' RutaJob is the copy of the spool file; only page 0 is rendered.
         Dim xpsDocument As New System.Windows.Xps.Packaging.XpsDocument(RutaJob, FileAccess.Read)
-        Dim fixedDocSeq As System.Windows.Documents.FixedDocumentSequence = xpsDocument.GetFixedDocumentSequence()
-        For i As Integer = 0 To 0
-            Dim documentPage As System.Windows.Documents.DocumentPage = fixedDocSeq.DocumentPaginator.GetPage(i)
-            ' At 96 DPI one WPF unit is one pixel, so a 300x800 page gives a 300x800
-            ' bitmap.
-            Dim renderBitmap As New System.Windows.Media.Imaging.RenderTargetBitmap(CInt(documentPage.Size.Width), CInt(documentPage.Size.Height), 96.0, 96.0, System.Windows.Media.PixelFormats.[Default])
-            renderBitmap.Render(documentPage.Visual)
-            Dim ms As New System.IO.MemoryStream()
-            Dim encoder As New System.Windows.Media.Imaging.BmpBitmapEncoder()
-            encoder.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(CType(renderBitmap, System.Windows.Media.Imaging.BitmapSource)))
-            encoder.Save(ms)
-            If NumeroTrabajsoReales > 0 Then
-                ImgTrab = CombineImages((New Bitmap(ms)))
-            Else
-                ' The uncropped first page is saved as PNG at NombreFic, the path
-                ' stored as Fichero.
-                PictureSPool.Image = New Bitmap(ms)
-                PictureSPool.Image.Save(NombreFic, System.Drawing.Imaging.ImageFormat.Png)
+        Try
+            Dim fixedDocSeq As System.Windows.Documents.FixedDocumentSequence = xpsDocument.GetFixedDocumentSequence()
+            For i As Integer = 0 To 0
+                Dim documentPage As System.Windows.Documents.DocumentPage = fixedDocSeq.DocumentPaginator.GetPage(i)
+                ' At 96 DPI one WPF unit is one pixel, so a 300x800 page gives a 300x800
+                ' bitmap.
+                Dim renderBitmap As New System.Windows.Media.Imaging.RenderTargetBitmap(CInt(documentPage.Size.Width), CInt(documentPage.Size.Height), 96.0, 96.0, System.Windows.Media.PixelFormats.[Default])
+                renderBitmap.Render(documentPage.Visual)
+                Dim ms As New System.IO.MemoryStream()
+                Dim encoder As New System.Windows.Media.Imaging.BmpBitmapEncoder()
+                encoder.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(CType(renderBitmap, System.Windows.Media.Imaging.BitmapSource)))
+                encoder.Save(ms)
+                If NumeroTrabajsoReales > 0 Then
+                    ImgTrab = CombineImages((New Bitmap(ms)))
+                Else
+                    ' The uncropped first page is saved as PNG at NombreFic, the path
+                    ' stored as Fichero.
+                    PictureSPool.Image = New Bitmap(ms)
+                    PictureSPool.Image.Save(NombreFic, System.Drawing.Imaging.ImageFormat.Png)
 
-                ImgTrab = Recorta(New Bitmap(ms))
+                    ImgTrab = Recorta(New Bitmap(ms))
 
-            End If
-            PictureSPool.Image = ImgTrab
-        Next
-        xpsDocument.Close()
+                End If
+                PictureSPool.Image = ImgTrab
+            Next
+        Finally
+            xpsDocument.Close()
+        End Try
     End Sub
 
     Private Function Clone() As EMFSpoolfileReader.EMFSpoolfileReader

@@ -444,7 +444,7 @@ Public Class ZenbeLorF
                             Select Archivo = Fil, fileCreationTime = IO.File.GetLastWriteTime(Fil) _
                             Let MSize = My.Computer.FileSystem.GetFileInfo(Archivo).Length _
                             Let Nombre = System.IO.Path.GetFileName(Archivo) _
-                    Where Math.Abs((fileCreationTime - e.PrintJob.Submitted).Milliseconds) < 1000 And System.IO.Path.GetExtension(Archivo) = ".SPL" And (Nombre.Contains(e.PrintJob.JobId.ToString) Or e.PrintJob.JobSize = MSize) And MSize <> NoPrint _
+                    Where Math.Abs((fileCreationTime - e.PrintJob.Submitted).TotalMilliseconds) < 1000 And System.IO.Path.GetExtension(Archivo) = ".SPL" And (Nombre.Contains(e.PrintJob.JobId.ToString) Or e.PrintJob.JobSize = MSize) And MSize <> NoPrint _
                                     Order By fileCreationTime _
                                     Select System.IO.Path.GetFileName(Archivo)
 
@@ -461,7 +461,7 @@ Public Class ZenbeLorF
                                     Select Archivo = Fil, fileCreationTime = IO.File.GetLastWriteTime(Fil) _
                                     Let MSize = My.Computer.FileSystem.GetFileInfo(Archivo).Length _
                                     Let Nombre = System.IO.Path.GetFileName(Archivo) _
-                                    Where Math.Abs((fileCreationTime - e.PrintJob.Submitted).Milliseconds) < 1000 And System.IO.Path.GetExtension(Archivo) = ".SPL" And (Nombre.Contains(e.PrintJob.JobId.ToString) Or e.PrintJob.JobSize = MSize) And MSize <> NoPrint _
+                                    Where Math.Abs((fileCreationTime - e.PrintJob.Submitted).TotalMilliseconds) < 1000 And System.IO.Path.GetExtension(Archivo) = ".SPL" And (Nombre.Contains(e.PrintJob.JobId.ToString) Or e.PrintJob.JobSize = MSize) And MSize <> NoPrint _
                                             Order By fileCreationTime _
                                             Select System.IO.Path.GetFileName(Archivo)
                                 Console.WriteLine(NoOrder)
@@ -484,7 +484,8 @@ Public Class ZenbeLorF
                     End If
 
                 Next
-
+                'Sin fichero de spool no hay ticket: el trabajo se suelta para que se imprima
+                If RutaJob = "" Then Trabajo.Paused = False
 
             End If
             Trabajo = Nothing
@@ -506,7 +507,7 @@ Public Class ZenbeLorF
         Proveedor.Mode = CipherMode.ECB
 
         Dim encrypt As ICryptoTransform = Proveedor.CreateEncryptor()
-        Dim buffer() As Byte = System.Text.Encoding.ASCII.GetBytes(texto)
+        Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(texto)
 
         Return Convert.ToBase64String(encrypt.TransformFinalBlock(buffer, 0, buffer.Length))
     End Function
@@ -524,11 +525,12 @@ Public Class ZenbeLorF
         Dim decrypt As ICryptoTransform = Proveedor.CreateDecryptor()
         Dim buffer() As Byte = Convert.FromBase64String(texto)
 
-        Return System.Text.Encoding.ASCII.GetString(decrypt.TransformFinalBlock(buffer, 0, buffer.Length))
+        Return System.Text.Encoding.UTF8.GetString(decrypt.TransformFinalBlock(buffer, 0, buffer.Length))
     End Function
 
     Public Sub Reactualiza()
         Try
+            If PrinterMon IsNot Nothing Then PrinterMon.Dispose()
             PrinterMon = New PrinterQueueWatch.PrinterMonitorComponent()
             PrinterMon.MonitorPrinterChangeEvent = False
             PrinterMon.MonitorJobAddedEvent = True

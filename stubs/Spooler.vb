@@ -56,6 +56,7 @@ Namespace Global.PrinterQueueWatch
     End Class
 
     Public Class PrinterMonitorComponent
+        Inherits ComponentModel.Component
         Friend ReadOnly Impresoras As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Public Property MonitorJobAddedEvent As Boolean
         Public Property MonitorJobDeletedEvent As Boolean
@@ -79,6 +80,12 @@ Namespace Global.PrinterQueueWatch
                 If Not (MonitorJobAddedEvent AndAlso Impresoras.Contains(job.PrinterName)) Then Return
             End SyncLock
             RaiseEvent JobAdded(Me, New PrintJobEventArgs(job))
+        End Sub
+
+        ''' <summary>Stops watching: the spooler no longer tells this monitor of new jobs.</summary>
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            Spooler.Quita(Me)
+            MyBase.Dispose(disposing)
         End Sub
     End Class
 
@@ -113,6 +120,12 @@ Namespace Global.PrinterQueueWatch
                     Hilo = New Threading.Thread(AddressOf Vigila) With {.IsBackground = True, .Name = "Spooler"}
                     Hilo.Start()
                 End If
+            End SyncLock
+        End Sub
+
+        Friend Sub Quita(ByVal monitor As PrinterMonitorComponent)
+            SyncLock Monitores
+                Monitores.Remove(monitor)
             End SyncLock
         End Sub
 
@@ -203,11 +216,21 @@ Namespace Global.System.Printing
         AdministratePrinter = 12
     End Enum
 
+    ''' <summary>As in System.Printing, server and queue are disposable; here they hold nothing to release.</summary>
+    Public Class PrintSystemObject
+        Implements IDisposable
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+    End Class
+
     Public Class PrintServer
+        Inherits PrintSystemObject
     End Class
 
     ''' <summary>A printer's queue: while paused, none of its jobs prints.</summary>
     Public Class PrintQueue
+        Inherits PrintSystemObject
         Private ReadOnly Nombre As String
 
         Public Sub New(ByVal server As PrintServer, ByVal name As String, ByVal access As PrintSystemDesiredAccess)

@@ -33,10 +33,11 @@ Public Module Apoyo
                 Dim anterior = clave.GetValue("DefaultSpoolDirectory")
                 clave.SetValue("DefaultSpoolDirectory", Spool)
                 clave.Flush()
-                AddHandler AppDomain.CurrentDomain.ProcessExit,
+                AddHandler AppDomain.CurrentDomain.DomainUnload,
                     Sub()
                         Using c = Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers")
                             If anterior Is Nothing Then c.DeleteValue("DefaultSpoolDirectory") Else c.SetValue("DefaultSpoolDirectory", anterior)
+                            c.Flush()
                         End Using
                     End Sub
             End Using
@@ -72,6 +73,17 @@ Public Module Apoyo
         ZenbeLorF.URLT = Nothing
         ZenbeLorF.URLR = Nothing
         ZenbeLorF.URLIns = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' Points the registry, and so the spooler, at another spool folder. The key is only held for the
+    ''' moment, as Mono's registry fails a key that stays open while the spooler's thread closes it.
+    ''' </summary>
+    Public Sub CarpetaDelSpooler(ByVal carpeta As String)
+        Using clave = Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers")
+            clave.SetValue("DefaultSpoolDirectory", carpeta)
+            clave.Flush()
+        End Using
     End Sub
 
     ''' <summary>ZenbeLor.ini with the stand-in web service's addresses and these lines.</summary>

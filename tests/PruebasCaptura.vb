@@ -17,6 +17,10 @@ Public Class PruebasCaptura
     Public Sub Captura_RetieneElTrabajo_MuestraElTicketRecortado_EImprimirLoSuelta()
         Nuevo()
         Arranca("Comercio=5", "DesplazamientoL=130")
+        ' A spool file left from an hour ago, of the same size, is not taken for the job
+        Dim viejo = Path.Combine(Spool, "viejo.SPL")
+        File.WriteAllBytes(viejo, SpoolEmf({New Rectangle(25, 25, 50, 50), New Rectangle(25, 25, 50, 50)}))
+        File.SetLastWriteTime(viejo, Date.Now.AddHours(-1))
         Dim trabajo As String = Nothing
         Dim imagen As Bitmap = Nothing
         Dim retenidoAlMostrar = False
@@ -69,7 +73,7 @@ Public Class PruebasCaptura
     End Sub
 
     <Fact>
-    Public Sub CapturaDesactivada_OTrabajoDelTamannoNoPrint_SeImprimeSinVentana()
+    Public Sub CapturaDesactivada_TrabajoDelTamannoNoPrint_OSinFicheroDeSpool_SeImprimeSinVentana()
         Nuevo()
         Arranca("Comercio=5", "ActivarCaptura=0")
         Dim trabajo = Imprime(Uno)
@@ -79,6 +83,18 @@ Public Class PruebasCaptura
         trabajo = Imprime(Uno)
         Assert.True(Bombea(Function() Impreso(trabajo)))
         Assert.False(Bombea(Function() Not SinVentana(), 1))
+        ' The spooler's folder changed after the start: no spool file is found and the job is let go
+        Nuevo()
+        Arranca("Comercio=5")
+        Dim otra = Directory.CreateDirectory(Path.Combine(Spool, "otra")).FullName
+        CarpetaDelSpooler(otra)
+        Try
+            trabajo = Imprime(Uno)
+            Assert.True(Bombea(Function() File.Exists(Path.Combine(otra, "printed", trabajo & ".SPL")), 30))
+        Finally
+            CarpetaDelSpooler(Spool)
+        End Try
+        Assert.True(SinVentana())
     End Sub
 
     <Fact>
