@@ -28,7 +28,7 @@ Public Class Ticket
 
     'Fichero con el ticket
     Private Trabajos As New List(Of Trabajo)
-    Private NumeroTrabajsoReales = 0
+    Private NumeroTrabajosReales = 0
     Private NombreFic = My.Application.Info.DirectoryPath & "\Temp\" & "Ticket_.png"
 
     ''' <summary>
@@ -130,7 +130,7 @@ Public Class Ticket
         PictureSPool.Image = Nothing
         NombreFic = My.Application.Info.DirectoryPath & "\Temp\" & "Ticket_.png"
         Trabajos = New List(Of Trabajo)
-        NumeroTrabajsoReales = 0
+        NumeroTrabajosReales = 0
         NuevoTrabajo(RutaJob, JobObj)
 
     End Sub
@@ -216,7 +216,7 @@ Public Class Ticket
                         If x.Pages(0).Texto IsNot Nothing Then
                             ' The first job is cropped; later jobs are cropped and appended below
                             ' the current image.
-                            If NumeroTrabajsoReales > 0 Then
+                            If NumeroTrabajosReales > 0 Then
                                 ImgTrab = CombineImages(x.Pages(0).Metafile)
                             Else
                                 ImgTrab = Recorta(x.Pages(0).Metafile)
@@ -249,7 +249,7 @@ Public Class Ticket
                 oT.tipo = JobObj.DataType
                 oT.JobObj = JobObj
                 Trabajos.Add(oT)
-                NumeroTrabajsoReales += 1
+                NumeroTrabajosReales += 1
             End If
 
         Catch ex As Exception
@@ -291,7 +291,7 @@ Public Class Ticket
                 Dim encoder As New System.Windows.Media.Imaging.BmpBitmapEncoder()
                 encoder.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(CType(renderBitmap, System.Windows.Media.Imaging.BitmapSource)))
                 encoder.Save(ms)
-                If NumeroTrabajsoReales > 0 Then
+                If NumeroTrabajosReales > 0 Then
                     ImgTrab = CombineImages((New Bitmap(ms)))
                 Else
                     ' The uncropped first page is saved as PNG at NombreFic, the path
