@@ -13,7 +13,7 @@ Public Class Ticket
     Public JobObj As PrinterQueueWatch.PrintJob
     Public RutaJob As String = ""
     Public Origen As ZenbeLorF
-    Public EMFRecordBase As New EMFSpoolfileReader.EMFSpoolfileReader
+    Public LectorEMF As New EMFSpoolfileReader.EMFSpoolfileReader
     '
     Private CurrentPrintPage As Integer 'To hold the current page
     Private ImgTrab As Image 'Imagen Ticket
@@ -201,31 +201,31 @@ Public Class Ticket
                 End Try
 
                 If TratadoEMF Then
-                    ' Clone hands back the shared reader after Reset, not a new one, so pages from
-                    ' the previous job are cleared.
-                    Dim x As EMFSpoolfileReader.EMFSpoolfileReader = Clone()
+                    ' ReiniciaLector hands back the shared reader after Reset, not a new one, so
+                    ' pages from the previous job are cleared.
+                    Dim Lector As EMFSpoolfileReader.EMFSpoolfileReader = ReiniciaLector()
                     Try
-                        x.GetTruePageCount(strDestFile)
+                        Lector.GetTruePageCount(strDestFile)
                     Catch ex2 As Exception
                         ' Just ignore this ?
                         Console.Write("File is either corrupt or not an EMF format spool file - " & ex2.Message & " - Error loading " & RutaJob)
                     End Try
                     ' A job with no pages is released to print and, no longer paused, is not added
                     ' to Trabajos.
-                    If x.Pages.Count > 0 Then
-                        If x.Pages(0).Texto IsNot Nothing Then
+                    If Lector.Pages.Count > 0 Then
+                        If Lector.Pages(0).Texto IsNot Nothing Then
                             ' The first job is cropped; later jobs are cropped and appended below
                             ' the current image.
                             If NumeroTrabajosReales > 0 Then
-                                ImgTrab = CombineImages(x.Pages(0).Metafile)
+                                ImgTrab = CombineImages(Lector.Pages(0).Metafile)
                             Else
-                                ImgTrab = Recorta(x.Pages(0).Metafile)
+                                ImgTrab = Recorta(Lector.Pages(0).Metafile)
                             End If
                             PictureSPool.Image = ImgTrab
                         End If
-                        x = Nothing
+                        Lector = Nothing
                     Else
-                        x = Nothing
+                        Lector = Nothing
                         JobObj.Paused = False
                     End If
                 End If
@@ -309,10 +309,10 @@ Public Class Ticket
         End Try
     End Sub
 
-    Private Function Clone() As EMFSpoolfileReader.EMFSpoolfileReader
-        Me.EMFRecordBase.Reset()
+    Private Function ReiniciaLector() As EMFSpoolfileReader.EMFSpoolfileReader
+        Me.LectorEMF.Reset()
 
-        Clone = Me.EMFRecordBase
+        ReiniciaLector = Me.LectorEMF
     End Function
 
     Private Function ConvertTextToImage(ByVal txt As Object) As Bitmap
