@@ -47,7 +47,7 @@ Public Class ZenbeLorF
     Const HTCLIENT = 1
     Const HTCAPTION = 2
     Const WM_NCHITTEST = &H84
-    Const WM_XBUTTONUP = &H202
+    Const WM_LBUTTONUP = &H202
 
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
         Try
