@@ -289,10 +289,10 @@ Public Class Ticket
                 renderBitmap.Render(documentPage.Visual)
                 Dim ms As New System.IO.MemoryStream()
                 Dim encoder As New System.Windows.Media.Imaging.BmpBitmapEncoder()
-                encoder.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(CType(renderBitmap, System.Windows.Media.Imaging.BitmapSource)))
+                encoder.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(renderBitmap))
                 encoder.Save(ms)
                 If NumeroTrabajosReales > 0 Then
-                    ImgTrab = CombineImages((New Bitmap(ms)))
+                    ImgTrab = CombineImages(New Bitmap(ms))
                 Else
                     ' The uncropped first page is saved as PNG at NombreFic, the path
                     ' stored as Fichero.
@@ -411,8 +411,7 @@ Public Class Ticket
     ''' </summary>
     Public Function GetTextFromXPS(ByVal Ruta) As String
         'Cargar el documento XPS
-        Dim Ficher = Ruta
-        Dim xpsDocument As New System.Windows.Xps.Packaging.XpsDocument(CType(Ficher, String), FileAccess.Read)
+        Dim xpsDocument As New System.Windows.Xps.Packaging.XpsDocument(CType(Ruta, String), FileAccess.Read)
         'Obtener el lector de secuencias del documento (no confundir con el lector del contenido de las paginas, que está de una en una)
         Dim xpsDocumentSequenceReader As System.Windows.Xps.Packaging.IXpsFixedDocumentSequenceReader = xpsDocument.FixedDocumentSequenceReader
         Dim sb As New System.Text.StringBuilder()
@@ -423,7 +422,6 @@ Public Class Ticket
                 'Leer el contenido de cada página
                 Dim xmlReader As Xml.XmlReader = page.XmlReader
                 If Not IsNothing(xmlReader) Then
-                    Dim fields = New List(Of String)
                     'Leer las cadenas de texto según como están guardadas (puede ser a nivel de caracter (así que se lee una cadena por caracter) o a nivel de cifras (leyendo número a número))
                     While xmlReader.Read()
                         If xmlReader.Name = "Glyphs" AndAlso xmlReader.HasAttributes = True AndAlso xmlReader.GetAttribute("UnicodeString") <> Nothing Then

@@ -554,11 +554,11 @@ Public Class ZenbeLorF
 
             Using OurWebClient As New System.Net.WebClient()
                 Using OurStream As IO.Stream = OurWebClient.OpenRead("http://www.google.com")
-                    Return 1
+                    Return True
                 End Using
             End Using
         Catch
-            Return 0
+            Return False
         End Try
     End Function
 
